@@ -33,7 +33,7 @@ Public NotInheritable Class MainPage
         Me.InitializeComponent()
     End Sub
 
-    Private Sub playButton_Click(sender As Object, e As Windows.UI.Xaml.RoutedEventArgs)
+    Private Sub playButton_Click(sender As Object, e As Windows.UI.Xaml.RoutedEventArgs) Handles playButton.Click
         ' 再生ボタンが押されたときの処理
         Select Case Me.playButton.Content.ToString()
             ' The button caption doubles as its state, so these strings must match the XAML
@@ -70,7 +70,7 @@ Public NotInheritable Class MainPage
 
     End Sub
 
-    Private Sub MediaElement1_MediaEnded(sender As Object, e As Windows.UI.Xaml.RoutedEventArgs)
+    Private Sub MediaElement1_MediaEnded(sender As Object, e As Windows.UI.Xaml.RoutedEventArgs) Handles MediaElement1.MediaEnded
         ''再生が終わったら再生ボタンのCaptionを戻しておく
         Me.ProgressRing1.IsActive = False
         Me.ProgressRing1.IsEnabled = False
@@ -224,7 +224,7 @@ Public NotInheritable Class MainPage
     ''' Stop discards the current memo: recording is stopped and its file is deleted rather than
     ''' kept.
     ''' </summary>
-    Private Async Sub stopButton_Click(sender As Object, e As RoutedEventArgs)
+    Private Async Sub stopButton_Click(sender As Object, e As RoutedEventArgs) Handles stopButton.Click
 
         '停止ボタンが押されたときの処理
         Await Me.myMediaCapture.StopRecordAsync()
@@ -256,7 +256,7 @@ Public NotInheritable Class MainPage
         Me.ComboBox1.SelectedIndex = -1
     End Sub
 
-    Private Async Sub fileNameListBox_SelectionChanged(sender As Object, e As Windows.UI.Xaml.Controls.SelectionChangedEventArgs)
+    Private Async Sub fileNameListBox_SelectionChanged(sender As Object, e As Windows.UI.Xaml.Controls.SelectionChangedEventArgs) Handles fileNameListBox.SelectionChanged
 
         ''ファイル再生処理
         Try
