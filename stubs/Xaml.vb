@@ -92,10 +92,13 @@ Namespace Windows.UI.Xaml
             Return o
         End Function
 
+        Private Shared Function Page() As Controls.Page
+            Return DirectCast(Window.Current.Content, Controls.Frame).Content
+        End Function
+
         Private Shared Function Screen() As String
-            Dim page = TryCast(TryCast(Window.Current.Content, Controls.Frame)?.Content, Controls.Page)
             Dim text As New StringBuilder()
-            For Each named In If(page?.Names, New Dictionary(Of String, UIElement))
+            For Each named In Page().Names
                 If named.Value.Visibility = Visibility.Visible Then text.AppendLine(named.Key & ": " & named.Value.State())
             Next
             If Popups.MessageDialog.Shown IsNot Nothing Then text.AppendLine("dialog: " & Popups.MessageDialog.Shown.State())
@@ -111,7 +114,7 @@ Namespace Windows.UI.Xaml
                 Return
             End If
             Dim words = line.Split(" "c)
-            Dim el = DirectCast(DirectCast(Window.Current.Content, Controls.Frame).Content, Controls.Page).FindName(words(0))
+            Dim el = Page().FindName(words(0))
             If words.Length = 2 AndAlso TypeOf el Is Controls.Selector Then
                 el.SelectedIndex = CInt(words(1))
             ElseIf TypeOf el Is Controls.Button AndAlso el.IsEnabled Then
