@@ -118,15 +118,19 @@ Public NotInheritable Class MainPage
 
         ' This must finish before the ComboBox starts a recording, because
         ' StartRecordToStorageFileAsync uses this object.
-        Await Me.myMediaCapture.InitializeAsync(Me.myCaptureInitSetting)
+        Try
+            Await Me.myMediaCapture.InitializeAsync(Me.myCaptureInitSetting)
+        Catch ex As Exception
+            Me.messageTextBlock.Text = ex.Message
+        End Try
 
         'mp4ファイル用のプロファイル
         Me.myProfile = MediaEncodingProfile.CreateMp4(VideoEncodingQuality.Auto)
     End Sub
 
     ''' <summary>
-    ''' Recording keeps running while this dialog is shown and is stopped only when the user presses
-    ''' OK.
+    ''' Recording keeps running while this dialog is shown and is stopped when the user presses OK or
+    ''' キャンセル.
     ''' </summary>
     Private Async Sub CountdownControl1_CountdownComplete(sender As Object, e As RoutedEventArgs) Handles CountdownControl1.CountdownComplete
 
@@ -138,6 +142,7 @@ Public NotInheritable Class MainPage
 
                                                  '録音停止
                                                  Await Me.myMediaCapture.StopRecordAsync()
+                                                 Me.stopButton.IsEnabled = False
 
                                                  Me.messageTextBlock.Text = "保存しました。"
 
@@ -151,11 +156,16 @@ Public NotInheritable Class MainPage
 
                                                  'リストを更新
                                                  Me.fileNameListBox.ItemsSource = myfileNameList
+                                                 Me.playButton.IsEnabled = True
 
                                                  'カウントダウンコントロール非表示
                                                  Me.CountdownControl1.Visibility = Windows.UI.Xaml.Visibility.Collapsed
                                              End Sub))
         md.Commands.Add(New UICommand("キャンセル", Async Sub()
+                                                    '録音停止
+                                                    Await Me.myMediaCapture.StopRecordAsync()
+                                                    Me.stopButton.IsEnabled = False
+
                                                     Me.messageTextBlock.Text = "保存を中止しました。"
 
                                                     ' VideosLibraryに保存していく ※プロジェクト/Package.appxmanifestで設定必須
@@ -183,7 +193,7 @@ Public NotInheritable Class MainPage
         Dim sf As StorageFolder
 
         ' A cleared ComboBox selection leaves SelectedItem as Nothing, so reading Content throws
-        ' and the Catch ends the handler without a message.
+        ' and the Catch hides the countdown again and ends the handler without a message.
         Try
             'カウントダウンコントロール表示
             Me.CountdownControl1.Visibility = Windows.UI.Xaml.Visibility.Visible
@@ -207,7 +217,7 @@ Public NotInheritable Class MainPage
             Dim recordFile As StorageFile = Await sf.CreateFileAsync(Me.myFileName, CreationCollisionOption.OpenIfExists)
 
             'ファイルへの録音開始
-            Dim action = Me.myMediaCapture.StartRecordToStorageFileAsync(Me.myProfile, recordFile)
+            Await Me.myMediaCapture.StartRecordToStorageFileAsync(Me.myProfile, recordFile)
 
 
             '停止ボタンを有効にする
@@ -215,7 +225,7 @@ Public NotInheritable Class MainPage
             Me.messageTextBlock.Text = String.Empty
 
         Catch ex As Exception
-
+            Me.CountdownControl1.Visibility = Windows.UI.Xaml.Visibility.Collapsed
         End Try
 
     End Sub

@@ -32,7 +32,7 @@ Public Class RecordingTests
             Dim recorded = StartRecording(app)
             app.WaitFor("dialog: 時間経過 [OK] [キャンセル]")
             app.Send("OK")
-            app.WaitFor("messageTextBlock: 保存しました。")
+            app.WaitFor("messageTextBlock: 保存しました。", "stopButton: [停止] disabled", "playButton: [再生]")
             Assert.True(New FileInfo(recorded).Length >= 80000)
         End Using
     End Sub
@@ -43,7 +43,7 @@ Public Class RecordingTests
             Dim recorded = StartRecording(app)
             app.WaitFor("dialog: 時間経過 [OK] [キャンセル]")
             app.Send("キャンセル")
-            app.WaitFor("messageTextBlock: 保存を中止しました。")
+            app.WaitFor("messageTextBlock: 保存を中止しました。", "stopButton: [停止] disabled")
             Assert.False(File.Exists(recorded))
             Assert.True(File.Exists(Path.Combine(app.SoundFolder, "old.mp4")))
         End Using
@@ -54,7 +54,8 @@ Public Class RecordingTests
         Using app As New RunningApp({})
             Dim recorded = StartRecording(app)
             app.Send("stopButton")
-            app.WaitFor("stopButton: [停止] disabled", "messageTextBlock: ")
+            Dim screen = app.WaitFor("stopButton: [停止] disabled", "messageTextBlock: ")
+            Assert.DoesNotContain("CountdownControl1", screen)
             Assert.False(File.Exists(recorded))
         End Using
     End Sub
