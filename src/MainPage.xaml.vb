@@ -59,7 +59,7 @@ Public NotInheritable Class MainPage
                 Me.fileNameListBox.Visibility = Windows.UI.Xaml.Visibility.Collapsed
 
                 'シーク位置を最初にもどす
-                Me.MediaElement1.Position = New TimeSpan(0)
+                Me.MediaElement1.Position = TimeSpan.Zero
 
                 '無選択の状態にしておく
                 Me.fileNameListBox.SelectedIndex = -1
